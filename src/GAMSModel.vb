@@ -92,7 +92,9 @@ Imports Microsoft.VisualBasic.Compatibility
 	Private Declare Function GGetLastError Lib "GAMSlink.dll" (ByVal ErrNum As Integer, <MarshalAs(UnmanagedType.AnsiBStr)> ByRef ErrMsg As String) As Integer
 	Private Declare Function GSetDebug Lib "GAMSlink.dll" (ByVal DebugOn As Boolean, ByVal DebugFileName As String, ByVal Append As Boolean) As Integer
 	Private Declare Function GCleanUp Lib "GAMSlink.dll" () As Integer
+#If Not STANDINS Then
 	Private Declare Function ShellExecute Lib "shell32.dll" Alias "ShellExecuteA" (ByVal hwnd As Integer, ByVal lpszOp As String, ByVal lpszFile As String, ByVal lpszParams As String, ByVal lpszDir As String, ByVal FsShowCmd As Integer) As Integer
+#End If
 	Public ReadOnly Property Version() As String
 		Get
 			Dim vbver As New System.Version
@@ -888,6 +890,22 @@ MakeWorkFilesErr:
 		End If
 	End Function
 	''' <summary>
+	''' Removes the model's work files from DirToClean: the 225a directory with its files, and the
+	''' .log and .lst files left beside it (Debug.log among them). DirToClean itself stays. When
+	''' AskPermission is True the user is asked first, and No keeps everything.
+	''' </summary>
+	Private Sub DeleteWorkFiles(ByRef DirToClean As String, ByRef AskPermission As Boolean)
+		If AskPermission Then
+			If MsgBoxResult.No = MsgBox("Delete the model's work files in " & DirToClean & "?", MsgBoxStyle.YesNo Or MsgBoxStyle.Question, "Delete Work Files") Then Exit Sub
+		End If
+		If Dir(DirToClean & "\225a", FileAttribute.Directory) <> "" Then
+			If Dir(DirToClean & "\225a\*.*") <> "" Then Kill(DirToClean & "\225a\*.*")
+			RmDir(DirToClean & "\225a")
+		End If
+		If Dir(DirToClean & "\*.log") <> "" Then Kill(DirToClean & "\*.log")
+		If Dir(DirToClean & "\*.lst") <> "" Then Kill(DirToClean & "\*.lst")
+	End Sub
+	''' <summary>
 	''' Copies only the public subset of the statistics. The range, network and split nonlinear
 	''' counts stay private.
 	''' </summary>
@@ -1067,11 +1085,15 @@ ErrGetInitPoint:
 	''' <summary>
 	''' Each component is passed through Dir, which returns its long form, so "C:\PROGRA~1\App"
 	''' becomes "C:\Program Files\App". If any component is not found, the result is "". Inputs
-	''' of 3 characters or fewer are returned unchanged.
+	''' of 3 characters or fewer, and paths without a drive letter, are returned unchanged.
 	''' </summary>
 	Private Function GetLongPathName(ByVal sShortName As String) As String
 		Dim sLongName As String
 		If Len(sShortName) <= 3 Then
+			GetLongPathName = sShortName : Exit Function
+		End If
+		' A path with no drive letter, such as /home/u/lib, has no short form to rebuild.
+		If Mid(sShortName, 2, 1) <> ":" Then
 			GetLongPathName = sShortName : Exit Function
 		End If
 		sShortName = sShortName & "\"

@@ -6,7 +6,9 @@ Public Class frmGAMSLinkDllProblem
     '*********************************************************
 
     Dim MYPATH As String
+#If Not STANDINS Then
     Private Declare Function ShellExecute Lib "shell32.dll" Alias "ShellExecuteA" (ByVal hwnd As Integer, ByVal lpszOp As String, ByVal lpszFile As String, ByVal lpszParams As String, ByVal lpszDir As String, ByVal FsShowCmd As Integer) As Integer
+#End If
     Private Declare Function GGAMSCompatibility Lib "GAMSlink.dll" () As Double
 
     Public Sub New()
@@ -54,6 +56,12 @@ Public Class frmGAMSLinkDllProblem
 
         'Handle the root directory as a special case:
         If Len(sShortName) <= 3 Then
+            GetLongPathName = sShortName
+            Exit Function
+        End If
+
+        'A path with no drive letter, such as /home/u/lib, comes back unchanged too:
+        If Mid(sShortName, 2, 1) <> ":" Then
             GetLongPathName = sShortName
             Exit Function
         End If

@@ -1,9 +1,11 @@
 Option Strict Off
 Option Explicit On
 Module modIsRunning
+#If Not STANDINS Then
     Declare Function OpenProcess Lib "kernel32" (ByVal dwDesiredAccess As Integer, ByVal bInheritHandle As Integer, ByVal dwProcessId As Integer) As Integer
     Declare Function GetExitCodeProcess Lib "kernel32" (ByVal hProcess As Integer, ByRef lpExitCode As Integer) As Integer
     Declare Function CloseHandle Lib "kernel32" (ByVal hObject As Integer) As Integer
+#End If
 
 Public Function IsRunning(ByRef idProg As Integer) As Boolean
 Dim lphProcess As Integer
