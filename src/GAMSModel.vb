@@ -82,6 +82,7 @@ Imports Microsoft.VisualBasic.Compatibility
 		Dim nNZJacobian As Integer
 		Dim nNZObj As Integer
 	End Structure
+#If Not STANDINS Then
 	Private Declare Function GStats Lib "GAMSlink.dll" (ByVal c_stub As String, ByRef GAMSStats As PrivateGAMSStatsType) As Integer
 	Private Declare Function GVarData Lib "GAMSlink.dll" (ByVal VarNum As Integer, <MarshalAs(UnmanagedType.AnsiBStr)> ByRef VarbName As String, ByRef VarbType As Short, ByRef LowBound As Double, ByRef UpBound As Double, ByRef NumFuncs As Integer) As Integer
 	Private Declare Function GNVars Lib "GAMSlink.dll" (ByVal FuncType As Integer, ByVal FuncNum As Integer, ByRef NumVars As Integer) As Integer
@@ -92,7 +93,6 @@ Imports Microsoft.VisualBasic.Compatibility
 	Private Declare Function GGetLastError Lib "GAMSlink.dll" (ByVal ErrNum As Integer, <MarshalAs(UnmanagedType.AnsiBStr)> ByRef ErrMsg As String) As Integer
 	Private Declare Function GSetDebug Lib "GAMSlink.dll" (ByVal DebugOn As Boolean, ByVal DebugFileName As String, ByVal Append As Boolean) As Integer
 	Private Declare Function GCleanUp Lib "GAMSlink.dll" () As Integer
-#If Not STANDINS Then
 	Private Declare Function ShellExecute Lib "shell32.dll" Alias "ShellExecuteA" (ByVal hwnd As Integer, ByVal lpszOp As String, ByVal lpszFile As String, ByVal lpszParams As String, ByVal lpszDir As String, ByVal FsShowCmd As Integer) As Integer
 #End If
 	Public ReadOnly Property Version() As String
@@ -1009,9 +1009,9 @@ ErrGetInitPoint:
 			' it, with Append set to False.
 			FileOpen(DebugFileNum, GAMSModelWorkDir & "\Debug.log", OpenMode.Output)
 			FileClose(DebugFileNum)
-			SetDebugMode = Me.GSetDebug(True, GAMSModelWorkDir & "\Debug.Log", False)
+			SetDebugMode = GSetDebug(True, GAMSModelWorkDir & "\Debug.Log", False)
 		ElseIf Not DebugOn Then
-			SetDebugMode = Me.GSetDebug(False, GAMSModelWorkDir & "\Debug.Log", False)
+			SetDebugMode = GSetDebug(False, GAMSModelWorkDir & "\Debug.Log", False)
 		End If
 		If SetDebugMode = 0 Or SetDebugMode = 55 Then
 			SetDebugMode = -1

@@ -8,8 +8,8 @@ Public Class frmGAMSLinkDllProblem
     Dim MYPATH As String
 #If Not STANDINS Then
     Private Declare Function ShellExecute Lib "shell32.dll" Alias "ShellExecuteA" (ByVal hwnd As Integer, ByVal lpszOp As String, ByVal lpszFile As String, ByVal lpszParams As String, ByVal lpszDir As String, ByVal FsShowCmd As Integer) As Integer
-#End If
     Private Declare Function GGAMSCompatibility Lib "GAMSlink.dll" () As Double
+#End If
 
     Public Sub New()
         MyBase.New()

@@ -26,6 +26,10 @@ Public Class DialogAnswers
                 If Replies.Count > 0 AndAlso Replies.Peek() = "Stop" AndAlso f.Controls("cmdStop").Visible Then
                     CType(f.Controls("cmdStop"), Button).PerformClick()
                     Replies.Dequeue()
+                ElseIf forms.Count = 1 AndAlso Form.ActiveForm IsNot f Then
+                    ' The window manager does not always focus it again, and the load starts when
+                    ' it is activated; the form starts a load only once a showing.
+                    f.GetType().GetMethod("OnActivated", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(f, {EventArgs.Empty})
                 End If
                 Continue For
             End If
@@ -47,18 +51,14 @@ Public Class DialogAnswers
 
     Private Shared Sub Reply(f As Form, r As String)
         If r = "Close" Then f.Close() : Exit Sub
-        Dim take As Boolean
         For Each c As Control In f.Controls
             If r.StartsWith("/") AndAlso c.GetType().Name = "FolderBrowserTreeView" Then
                 Dim dialog = c.GetType().GetField("parentDialog", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(c)
                 CType(dialog, FolderBrowserDialog).SelectedPath = r
                 r = "OK"
-            ElseIf r.StartsWith("/") AndAlso c.Text = "File name:" Then
-                take = True
-            ElseIf take AndAlso TypeOf c Is ComboBox Then
+            ElseIf r.StartsWith("/") AndAlso TypeOf c Is ComboBox AndAlso CType(c, ComboBox).DropDownStyle = ComboBoxStyle.DropDown Then
                 c.Text = r
                 r = "Open"
-                take = False
             ElseIf r.StartsWith("=") AndAlso TypeOf c Is TextBox Then
                 c.Text = r.Substring(1)
                 r = "OK"
