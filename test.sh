@@ -4,5 +4,6 @@
 set -e
 cd "$(dirname "$0")"
 dotnet build tests/GAMSFileReaderNET.Tests.vbproj
+dotnet build example/Example.vbproj
 runner="${NUGET_PACKAGES:-$HOME/.nuget/packages}/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe"
 MONO_IOMAP=all xvfb-run -a sh -c "openbox & sleep 1; mono '$runner' tests/bin/Debug/net48/GAMSFileReaderNET.Tests.dll -parallel none -noshadow"

@@ -376,7 +376,7 @@ Imports Microsoft.VisualBasic.Compatibility
 		If ReadGAMSErrorCode <> -1 Then
 			ReadGAMSErrorCode = 1
 			MsgBox("GAMSKEEP.EXE not found." & vbCrLf & "Model reading aborted.")
-			Exit Function
+			Return ReadGAMSErrorCode
 		End If
 		If mvarAllowModelRecoveryAndSaving Then
 			If mvarUseCustomWorkDir Then
@@ -392,12 +392,12 @@ Imports Microsoft.VisualBasic.Compatibility
 						Else
 							ReadGAMSErrorCode = 2
 							MsgBox("No model was found within that directory!" & vbCrLf & "Model reading aborted.")
-							Exit Function
+							Return ReadGAMSErrorCode
 						End If
 					Else : 'empty string returned
 						ReadGAMSErrorCode = 2
 						MsgBox("No/Invalid directory chosen." & vbCrLf & "Model reading aborted.")
-						Exit Function
+						Return ReadGAMSErrorCode
 					End If
 				End If
 			ElseIf Not mvarUseCustomWorkDir Then
@@ -415,7 +415,7 @@ RunGAMSFileChooser:
 		If ReadGAMSErrorCode <> -1 Then
 			ReadGAMSErrorCode = 2
 			MsgBox("No file chosen." & vbCrLf & "Model reading aborted.")
-			Exit Function
+			Return ReadGAMSErrorCode
 		End If
 		If mvarUseCustomWorkDir Then
 			If MsgBoxResult.Yes = MsgBox("Would you like to specify a directory to store this model's work files? " & vbCrLf & "These files can be preserved so that they can be recovered at another time for faster loading." & vbCrLf & vbCrLf & "Clicking 'No' will store the work files in the default location, " & vbCrLf & mvarDefaultWorkDir, MsgBoxStyle.YesNo Or MsgBoxStyle.Question) Then
@@ -424,7 +424,7 @@ ReturnToChooseLocation:
 				If ReadGAMSErrorCode <> -1 Then
 					ReadGAMSErrorCode = 2
 					MsgBox("No/Invalid storage location specified." & vbCrLf & "Model reading aborted.")
-					Exit Function
+					Return ReadGAMSErrorCode
 				Else
 					If OldModelFilesExist(GAMSModelWorkDir) Then
 						Dim YesNoCancelResponse As Integer
@@ -484,6 +484,7 @@ errreadgams:
 				'error in running Gamskeep - launch failed.
 				ReadGAMSErrorCode = 3
 				MsgBox("GAMSKEEP.exe launch failed." & vbCrLf & "Model reading aborted.", 0, "GAMSFileReader")
+				frmProgress.DefInstance.CloseWindow()
 				Exit Sub
 			End If
 		End If
@@ -693,6 +694,7 @@ EndGetGAMSModel:
 		Exit Sub
 NotVeryGoodEndGetGAMSModel:
 		MsgBox("You may be able to discover the source of the problem by inspecting the .log and .lst files in " & GAMSModelWorkDir & "." & vbCrLf & "Press OK to view this directory.")
+		Call New frmGAMSLinkDllProblem().ShowDialog()
 		ShowLogFiles(GAMSModelWorkDir)
 		' No files are deleted on this path, so the work directory can still be inspected.
 		GCleanUp()
@@ -1036,13 +1038,13 @@ ErrGetInitPoint:
 			Err.Raise(-2147220973, , "GAMSFileReader.dll error in GetNVars: " & FunctionType & " is not a valid function type number")
 		End If
 		If FunctionType = 1 Then
-			If FunctionNum < 0 Or FunctionNum > mvarStats.n_Con Then
+			If FunctionNum < 0 Or FunctionNum >= mvarStats.n_Con Then
 				Err.Raise(-2147220973, , "GAMSFileReader.dll error in GetNVars: " & FunctionNum & " is not a valid constraint number")
 			Else
 				NumVars = mvarCon(FunctionNum).NumVars
 			End If
 		ElseIf FunctionType = 0 Then
-			If FunctionNum < 0 Or FunctionNum > mvarStats.n_Obj Then
+			If FunctionNum < 0 Or FunctionNum >= mvarStats.n_Obj Then
 				Err.Raise(-2147220973, , "GAMSFileReader.dll error in GetNVars: " & FunctionNum & " is not a valid objective number")
 			Else
 				NumVars = mvarObj(FunctionNum).NumVars
@@ -1050,7 +1052,7 @@ ErrGetInitPoint:
 		End If
 	End Sub
 	Public Sub GetConData(ByVal ConNum As Integer, ByRef ConName As String, ByRef ConType As Short, ByRef LwrBound As Double, ByRef UprBound As Double, ByRef VarNum() As Integer, ByRef AlgShape As Short)
-		If ConNum < 0 Or ConNum > mvarStats.n_Con Then
+		If ConNum < 0 Or ConNum >= mvarStats.n_Con Then
 			Err.Raise(-2147220973, , "GAMSFileReader.dll error in GetConData: " & ConNum & " is not a valid constraint number")
 		Else
 			ConName = mvarCon(ConNum).Name
@@ -1062,7 +1064,7 @@ ErrGetInitPoint:
 		End If
 	End Sub
 	Public Sub GetObjData(ByVal ObjNum As Integer, ByRef ObjName As String, ByRef ObjSense As Short, ByRef VarNum() As Integer, ByRef AlgShape As Short)
-		If ObjNum < 0 Or ObjNum > mvarStats.n_Obj Then
+		If ObjNum < 0 Or ObjNum >= mvarStats.n_Obj Then
 			Err.Raise(-2147220973, , "GAMSFileReader.dll error in GetObjData: " & ObjNum & " is not a valid objective number")
 		Else
 			ObjName = mvarObj(ObjNum).Name

@@ -2,7 +2,8 @@
 ''' Answers the library's dialogs, in order, from a Forms timer that ticks inside their modal
 ''' loops. A reply is a button's text, "=text" typed into an input box before OK, a path chosen
 ''' in a file or folder dialog, "Stop" for the progress form's Stop button, or "Close".
-''' Messages holds the text of every message box met, and the title of every other dialog; one met with no reply left is closed.
+''' Messages holds the text of every message box met, the problem form's compatibility line, and
+''' the title of every other dialog; one met with no reply left is closed.
 ''' </summary>
 Public Class DialogAnswers
     Implements IDisposable
@@ -24,12 +25,14 @@ Public Class DialogAnswers
         For Each f In forms
             If f.Name = "frmProgress" Then
                 If Replies.Count > 0 AndAlso Replies.Peek() = "Stop" AndAlso f.Controls("cmdStop").Visible Then
-                    CType(f.Controls("cmdStop"), Button).PerformClick()
+                    ' Clicked even while a message box of the load holds the form disabled.
+                    GetType(Control).GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(f.Controls("cmdStop"), {EventArgs.Empty})
                     Replies.Dequeue()
                 ElseIf forms.Count = 1 AndAlso Form.ActiveForm IsNot f Then
                     ' The window manager does not always focus it again, and the load starts when
-                    ' it is activated; the form starts a load only once a showing.
-                    f.GetType().GetMethod("OnActivated", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(f, {EventArgs.Empty})
+                    ' it is activated (once a showing); posted, so that the load's dialogs see ticks.
+                    Dim activated = f.GetType().GetMethod("OnActivated", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+                    f.BeginInvoke(Sub() activated.Invoke(f, {EventArgs.Empty}))
                 End If
                 Continue For
             End If
@@ -46,6 +49,7 @@ Public Class DialogAnswers
 
     Private Shared Function TextOf(f As Form) As String
         Dim field = f.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+        If f.Controls.ContainsKey("lblCompatibility") Then Return f.Controls("lblCompatibility").Text
         Return If(field Is Nothing, f.Text, CStr(field.GetValue(f)))
     End Function
 

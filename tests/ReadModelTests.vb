@@ -49,6 +49,19 @@ Solve plant using nlp maximizing z;
         Return m
     End Function
 
+    ''' <summary>What Action writes to standard output, where the ShellExecute stand-in writes.</summary>
+    Friend Shared Function Printed(ByVal Action As Action) As String
+        Dim original = Console.Out
+        Dim output As New StringWriter
+        Console.SetOut(output)
+        Try
+            Action()
+        Finally
+            Console.SetOut(original)
+        End Try
+        Return output.ToString()
+    End Function
+
     <Fact>
     Public Sub ReadsTheModelFromTheFile()
         Dim m = Loaded(Plant)
@@ -95,6 +108,27 @@ Solve plant using nlp maximizing z;
         Assert.Equal(6 + Math.Log(2), value)
         x(0) = -1
         Assert.Equal(0S, m.GetFuncVal(2, 1, x, value))
+        m.CleanUp(False)
+    End Sub
+
+    <Fact>
+    Public Sub NumbersOutOfRangeRaiseTheAccessorError()
+        Dim m = Loaded(Plant)
+        Dim name As String = Nothing, type As Short, lower, upper As Double, varNums() As Integer = Nothing, shape As Short, count As Integer
+        For Each dataCall As Action In {
+                Sub() name = m.VarbName(4),
+                Sub() count = m.ConNumVars(-1),
+                Sub() m.GetNVars(3, 1, count),
+                Sub() m.GetNVars(1, 0, count),
+                Sub() m.GetConData(3, name, type, lower, upper, varNums, shape),
+                Sub() m.GetObjData(1, name, type, varNums, shape)}
+            Try
+                dataCall()
+                Assert.Fail("no error")
+            Catch ex As Exception When Not TypeOf ex Is Xunit.Sdk.XunitException
+                Assert.Equal(-2147220973, Err.Number)
+            End Try
+        Next
         m.CleanUp(False)
     End Sub
 
