@@ -8,6 +8,7 @@ Module Example
             Options(i) = CBool(args(i))
         Next
         Dim Model As Object = CreateObject("GAMSModel_NET.GAMSModel")
+        Console.WriteLine("GAMSModel version " & Model.Version)
         Dim Result As Short = Model.ReadGAMSFile(Options(0), Options(1), Options(2), Options(3))
         Console.WriteLine("ReadGAMSFile: " & Result)
         If Result <> -1 Then Return Result
