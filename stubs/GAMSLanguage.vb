@@ -197,8 +197,7 @@ Friend Class KeptModel
                     Dim v As New Variable With {.Name = TakeName(), .Type = 6, .Lower = -1.0E+20, .Upper = 1.0E+20}
                     If Kind = "integer" Then v.Type = 7
                     If Kind = "binary" Then v.Type = 8 : v.Upper = 1
-                    If Kind <> "free" Then v.Lower = If(Kind = "negative", -1.0E+20, 0)
-                    If Kind = "negative" Then v.Upper = 0
+                    If Kind = "negative" Then v.Upper = 0 Else If Kind <> "free" Then v.Lower = 0
                     Declared(v.Name) = v
                 Loop While Accept(",")
             Case "equation", "equations"
