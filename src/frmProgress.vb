@@ -117,9 +117,12 @@ Partial Friend Class frmProgress
     Public Sub CloseWindow()
         ' Must be True before Close, or the Closing handler cancels the close.
         StopNow = True
-        ' Reset so the next Start reads again.
         AlreadyBeenActivatedOnce = False
         Close()
+        ' Disposed, so that DefInstance makes a new form for the next Start, whose first showing
+        ' raises Activated and starts the read; a closed dialog is only hidden, and may still
+        ' count as active, so showing it again raises no Activated.
+        Dispose()
     End Sub
 
     Public Sub setMessage(ByRef msg As String)

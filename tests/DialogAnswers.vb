@@ -28,11 +28,6 @@ Public Class DialogAnswers
                     ' Clicked even while a message box of the load holds the form disabled.
                     GetType(Control).GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(f.Controls("cmdStop"), {EventArgs.Empty})
                     Replies.Dequeue()
-                ElseIf forms.Count = 1 AndAlso Form.ActiveForm IsNot f Then
-                    ' The window manager does not always focus it again, and the load starts when
-                    ' it is activated (once a showing); posted, so that the load's dialogs see ticks.
-                    Dim activated = f.GetType().GetMethod("OnActivated", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
-                    f.BeginInvoke(Sub() activated.Invoke(f, {EventArgs.Empty}))
                 End If
                 Continue For
             End If

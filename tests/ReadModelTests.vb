@@ -141,6 +141,12 @@ Solve plant using nlp maximizing z;
             Assert.Equal("Objective variable can only appear in objective equation.", answers.Messages.Last())
             Assert.Contains("(106)", answers.Messages(1))
         End Using
+        File.WriteAllText(gms, Plant)
+        Using answers As New DialogAnswers("No", gms)
+            Assert.Equal(-1S, m.ReadGAMSFile(False, True, False, False))
+        End Using
+        Assert.Equal({"x", "y", "n", "b"}, Enumerable.Range(0, m.NumVars).Select(Function(i) m.VarbName(i)))
+        m.CleanUp(False)
     End Sub
 
     <Fact>
