@@ -97,8 +97,8 @@ Imports Microsoft.VisualBasic.Compatibility
 #End If
 	Public ReadOnly Property Version() As String
 		Get
-			Dim vbver As New System.Version
-			Version = vbver.Major + 1 & "." & vbver.Minor + 1 & "." & vbver.Build + 1 & "." & vbver.Revision + 1
+			Dim vbver As System.Version = System.Reflection.Assembly.GetExecutingAssembly().GetName().Version
+			Version = vbver.Major & "." & vbver.Minor & "." & vbver.Build & "." & vbver.Revision
 		End Get
 	End Property
 	''' <summary>
@@ -988,7 +988,7 @@ errfungetfunc:
 			' something went wrong.
 			GGetLastError(GetInitPoint, ErrString)
 			MsgBox("Problem with GVarLevels call in GAMSLink.dll.  " & Chr(34) & ErrString & Chr(34) & " (" & GetInitPoint & ")", 48, "GAMSFileReader")
-			GetInitPoint = 0
+			GetInitPoint = 1
 			Exit Function
 		End If
 		Exit Function

@@ -109,6 +109,11 @@ Solve plant using nlp maximizing z;
         x(0) = -1
         Assert.Equal(0S, m.GetFuncVal(2, 1, x, value))
         m.CleanUp(False)
+        ' With no model left, GVarLevels fails and the failure is reported.
+        Using answers As New DialogAnswers("OK")
+            Assert.Equal(1, m.GetInitPoint(x))
+            Assert.StartsWith("Problem with GVarLevels call", answers.Messages.Single())
+        End Using
     End Sub
 
     <Fact>

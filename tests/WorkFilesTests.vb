@@ -43,6 +43,11 @@ Public Class WorkFilesTests
         Using answers As New DialogAnswers("No", gms, "Yes", chosen, "Cancel")
             Assert.Equal(6S, New GAMSModel().ReadGAMSFile(True, True, False, False))
         End Using
+        ' No folder chosen for the work files.
+        Using answers As New DialogAnswers("No", gms, "Yes", "Cancel", "OK")
+            Assert.Equal(2S, New GAMSModel().ReadGAMSFile(True, True, False, False))
+            Assert.Equal("No/Invalid storage location specified." & vbCrLf & "Model reading aborted.", answers.Messages.Last())
+        End Using
     End Sub
 
     <Fact>
