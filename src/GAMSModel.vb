@@ -483,7 +483,7 @@ errreadgams:
 			If ReadGAMSErrorCode <> -1 Then
 				'error in running Gamskeep - launch failed.
 				ReadGAMSErrorCode = 3
-				MsgBox("GAMSKEEP.exe launch failed." & vbCrLf & "Model reading aborted.", 0, "GAMSFileReader")
+				MsgBox("GAMSKEEP.exe launch failed." & vbCrLf & "Model reading aborted.", MsgBoxStyle.OKOnly, "GAMSFileReader")
 				frmProgress.DefInstance.CloseWindow()
 				Exit Sub
 			End If
@@ -504,7 +504,7 @@ errreadgams:
 
 		If WarnError <> 0 Then
 			GGetLastError(WarnError, errstring)
-			MsgBox("Error in retrieving statistics.  " & Chr(34) & errstring & Chr(34) & " (" & WarnError & ")." & vbCrLf & "Model reading aborted.", 48, "GAMSFileReader")
+			MsgBox("Error in retrieving statistics.  " & Chr(34) & errstring & Chr(34) & " (" & WarnError & ")." & vbCrLf & "Model reading aborted.", MsgBoxStyle.Exclamation, "GAMSFileReader")
 			' Only 106 skips the log-directory viewer. Every other GStats failure, including
 			' 101 and 102, ends with code 4 and opens the work directory.
 			If WarnError = 101 Then
@@ -521,7 +521,7 @@ errreadgams:
 				"2.  The model you are trying to load exceeds the GAMS distribution demo model size limits.")
 
 			ElseIf WarnError = 106 Then
-				MsgBox("Objective variable can only appear in objective equation.", 48, "GAMSFileReader")
+				MsgBox("Objective variable can only appear in objective equation.", MsgBoxStyle.Exclamation, "GAMSFileReader")
 				ReadGAMSErrorCode = 4
 				GoTo CleanUpGetGAMSModel
 			End If
@@ -552,7 +552,7 @@ errreadgams:
 			If WarnError > 0 Then
 				' something went wrong.
 				GGetLastError(WarnError, errstring)
-				MsgBox("Problem with GVarData call in GAMSLink.dll.  " & Chr(34) & errstring & Chr(34) & " (" & WarnError & ")." & vbCrLf & "Model reading aborted.", 48, "GAMSFileReader")
+				MsgBox("Problem with GVarData call in GAMSLink.dll.  " & Chr(34) & errstring & Chr(34) & " (" & WarnError & ")." & vbCrLf & "Model reading aborted.", MsgBoxStyle.Exclamation, "GAMSFileReader")
 				ReadGAMSErrorCode = 5
 				GoTo NotVeryGoodEndGetGAMSModel
 			End If
@@ -564,7 +564,7 @@ errreadgams:
 			WarnError = GNVars(c_Const, Count, mvarCon(Count).NumVars)
 			If WarnError > 0 Then
 				GGetLastError(WarnError, errstring)
-				MsgBox("Problem with GNVars call in GAMSLink.dll.  " & Chr(34) & errstring & Chr(34) & " (" & WarnError & ")." & vbCrLf & "Model reading aborted.", 48, "GAMSFileReader")
+				MsgBox("Problem with GNVars call in GAMSLink.dll.  " & Chr(34) & errstring & Chr(34) & " (" & WarnError & ")." & vbCrLf & "Model reading aborted.", MsgBoxStyle.Exclamation, "GAMSFileReader")
 				ReadGAMSErrorCode = 5
 				GoTo NotVeryGoodEndGetGAMSModel
 			End If
@@ -579,7 +579,7 @@ errreadgams:
 			WarnError = GNVars(c_Obj, Count, mvarObj(Count).NumVars)
 			If WarnError > 0 Then
 				GGetLastError(WarnError, errstring)
-				MsgBox("Problem with GNVars call in GAMSLink.dll.  " & Chr(34) & errstring & Chr(34) & " (" & WarnError & ")." & vbCrLf & "Model reading aborted.", 48, "GAMSFileReader")
+				MsgBox("Problem with GNVars call in GAMSLink.dll.  " & Chr(34) & errstring & Chr(34) & " (" & WarnError & ")." & vbCrLf & "Model reading aborted.", MsgBoxStyle.Exclamation, "GAMSFileReader")
 				ReadGAMSErrorCode = 5
 				GoTo NotVeryGoodEndGetGAMSModel
 			End If
@@ -593,7 +593,7 @@ errreadgams:
 			WarnError = GRowData(c_Const, Count, mvarCon(Count).Name, mvarCon(Count).BoundType, mvarCon(Count).LwrBound, mvarCon(Count).UprBound, mvarCon(Count).VarNum, mvarCon(Count).AlgShape)
 			If WarnError > 0 Then
 				GGetLastError(WarnError, errstring)
-				MsgBox("Problem with GRowData call in GAMSLink.dll.  " & Chr(34) & errstring & Chr(34) & " (" & WarnError & ")." & vbCrLf & "Model reading aborted.", 48, "GAMSFileReader")
+				MsgBox("Problem with GRowData call in GAMSLink.dll.  " & Chr(34) & errstring & Chr(34) & " (" & WarnError & ")." & vbCrLf & "Model reading aborted.", MsgBoxStyle.Exclamation, "GAMSFileReader")
 				ReadGAMSErrorCode = 5
 				GoTo NotVeryGoodEndGetGAMSModel
 			End If
@@ -605,7 +605,7 @@ errreadgams:
 			WarnError = GRowData(c_Obj, Count, mvarObj(Count).Name, mvarObj(Count).BoundType, mvarObj(Count).LwrBound, mvarObj(Count).UprBound, mvarObj(Count).VarNum, mvarObj(Count).AlgShape)
 			If WarnError > 0 Then
 				GGetLastError(WarnError, errstring)
-				MsgBox("Problem with GRowData call in GAMSLink.dll.  " & Chr(34) & errstring & Chr(34) & " (" & WarnError & ")." & vbCrLf & "Model reading aborted.", 48, "GAMSFileReader")
+				MsgBox("Problem with GRowData call in GAMSLink.dll.  " & Chr(34) & errstring & Chr(34) & " (" & WarnError & ")." & vbCrLf & "Model reading aborted.", MsgBoxStyle.Exclamation, "GAMSFileReader")
 				ReadGAMSErrorCode = 5
 				GoTo NotVeryGoodEndGetGAMSModel
 			End If
@@ -718,7 +718,7 @@ CleanUpGetGAMSModel:
 			If FileLen(MYPATH & "\GAMSKEEPPath.txt") <> 0 Then
 				PathFileNum = FreeFile()
 				FileOpen(PathFileNum, MYPATH & "\GAMSKEEPPath.txt", OpenMode.Input)
-				GAMSKEEPPath = LineInput(1)
+				GAMSKEEPPath = LineInput(PathFileNum)
 				FileClose(PathFileNum)
 				' If Dir raises an error on the cached path, the path is cleared and the user
 				' is prompted for it.
@@ -869,7 +869,7 @@ MakeWorkFilesErr:
 		If CleanUp Then
 			' something went wrong.
 			GGetLastError(CleanUp, ErrString)
-			MsgBox("Problem with GCleanUp call in GAMSLink.dll.  " & Chr(34) & ErrString & Chr(34) & " (" & CleanUp & ")", 48, "GAMSFileReader")
+			MsgBox("Problem with GCleanUp call in GAMSLink.dll.  " & Chr(34) & ErrString & Chr(34) & " (" & CleanUp & ")", MsgBoxStyle.Exclamation, "GAMSFileReader")
 		Else
 			CleanUp = -1
 			ModelAlreadyLoaded = False
@@ -943,7 +943,7 @@ MakeWorkFilesErr:
 			End If
 		Else
 			GGetLastError(GetGradient, ErrString)
-			MsgBox("Problem with GGradEval call in GAMSLink.dll.  " & Chr(34) & ErrString & Chr(34) & " (" & GetGradient & ")", 48, "GAMSFileReader")
+			MsgBox("Problem with GGradEval call in GAMSLink.dll.  " & Chr(34) & ErrString & Chr(34) & " (" & GetGradient & ")", MsgBoxStyle.Exclamation, "GAMSFileReader")
 			GetGradient = 1
 		End If
 		Exit Function
@@ -970,7 +970,7 @@ errgradmsg:
 			End If
 		Else
 			GGetLastError(GetFuncVal, ErrString)
-			MsgBox("Problem with GFuncEval call in GAMSLink.dll.  " & Chr(34) & ErrString & Chr(34) & " (" & GetFuncVal & ")", 48, "GAMSFileReader")
+			MsgBox("Problem with GFuncEval call in GAMSLink.dll.  " & Chr(34) & ErrString & Chr(34) & " (" & GetFuncVal & ")", MsgBoxStyle.Exclamation, "GAMSFileReader")
 			GetFuncVal = 1
 		End If
 		Exit Function
@@ -987,7 +987,7 @@ errfungetfunc:
 		If GetInitPoint Then
 			' something went wrong.
 			GGetLastError(GetInitPoint, ErrString)
-			MsgBox("Problem with GVarLevels call in GAMSLink.dll.  " & Chr(34) & ErrString & Chr(34) & " (" & GetInitPoint & ")", 48, "GAMSFileReader")
+			MsgBox("Problem with GVarLevels call in GAMSLink.dll.  " & Chr(34) & ErrString & Chr(34) & " (" & GetInitPoint & ")", MsgBoxStyle.Exclamation, "GAMSFileReader")
 			GetInitPoint = 1
 			Exit Function
 		End If
@@ -1019,7 +1019,7 @@ ErrGetInitPoint:
 			SetDebugMode = -1
 		Else
 			GGetLastError(SetDebugMode, ErrString)
-			MsgBox("Problem with GSetDebug call in GAMSLink.dll.  " & Chr(34) & ErrString & Chr(34) & " (" & SetDebugMode & ").", 48, "GAMSFileReader")
+			MsgBox("Problem with GSetDebug call in GAMSLink.dll.  " & Chr(34) & ErrString & Chr(34) & " (" & SetDebugMode & ").", MsgBoxStyle.Exclamation, "GAMSFileReader")
 		End If
 	End Function
 	Public Sub GetVarData(ByVal VarNum As Integer, ByRef VarbName As String, ByRef VarbType As Short, ByRef LwrBound As Double, ByRef UprBound As Double, ByRef NumCons As Integer)
@@ -1034,16 +1034,16 @@ ErrGetInitPoint:
 		End If
 	End Sub
 	Public Sub GetNVars(ByVal FunctionNum As Integer, ByVal FunctionType As Short, ByRef NumVars As Integer)
-		If FunctionType < 0 Or FunctionType > 1 Then
+		If FunctionType < c_Obj Or FunctionType > c_Const Then
 			Err.Raise(-2147220973, , "GAMSFileReader.dll error in GetNVars: " & FunctionType & " is not a valid function type number")
 		End If
-		If FunctionType = 1 Then
+		If FunctionType = c_Const Then
 			If FunctionNum < 0 Or FunctionNum >= mvarStats.n_Con Then
 				Err.Raise(-2147220973, , "GAMSFileReader.dll error in GetNVars: " & FunctionNum & " is not a valid constraint number")
 			Else
 				NumVars = mvarCon(FunctionNum).NumVars
 			End If
-		ElseIf FunctionType = 0 Then
+		ElseIf FunctionType = c_Obj Then
 			If FunctionNum < 0 Or FunctionNum >= mvarStats.n_Obj Then
 				Err.Raise(-2147220973, , "GAMSFileReader.dll error in GetNVars: " & FunctionNum & " is not a valid objective number")
 			Else
