@@ -474,7 +474,7 @@ errreadgams:
 	''' </summary>
 	Friend Sub StartModelReading()
 		Dim errstring As String
-		Dim VarIdx, i, j As Integer
+		Dim VarIdx As Integer
 		Dim Count, Count2 As Integer
 		Dim WarnError As Short
 		' When recovering a saved model, the existing work files are read as they are.
@@ -625,11 +625,9 @@ errreadgams:
 			' the load as cancelled.
 			If mvarCon(Count).NumVars Then
 				For Count2 = 0 To mvarCon(Count).NumVars - 1
-					i = Count
-					j = Count2
 					' = Count means variable belonging to constraint Count.
-					mvarVar(mvarCon(i).VarNum(j)).ConNum(UBound(mvarVar(mvarCon(i).VarNum(j)).ConNum)) = Count
-					ReDim Preserve mvarVar(mvarCon(i).VarNum(j)).ConNum(UBound(mvarVar(mvarCon(i).VarNum(j)).ConNum) + 1)
+					mvarVar(mvarCon(Count).VarNum(Count2)).ConNum(UBound(mvarVar(mvarCon(Count).VarNum(Count2)).ConNum)) = Count
+					ReDim Preserve mvarVar(mvarCon(Count).VarNum(Count2)).ConNum(UBound(mvarVar(mvarCon(Count).VarNum(Count2)).ConNum) + 1)
 				Next Count2
 			Else
 				If MsgBoxResult.No = MsgBox("Constraint " & mvarCon(Count).Name & " has no variables!" & vbCrLf & "Continue reading model?", MsgBoxStyle.YesNo, "Warning") Then
@@ -799,9 +797,7 @@ CantFindModelStorageLoc:
 		dlgDirectory.ShowDialog()
 		' SelectedPath stays "" when the dialog is cancelled, and every caller treats "" as no
 		' choice.
-		Dim bf_path As String = dlgDirectory.SelectedPath
-		dlgDirectory = Nothing
-		ShowDirectoryDialog = bf_path
+		ShowDirectoryDialog = dlgDirectory.SelectedPath
 	End Function
 	Private Function ShowOpenFileDialog(ByVal title As String, ByVal filter As String)
 		Dim openDialog As New System.Windows.Forms.OpenFileDialog
@@ -1102,7 +1098,7 @@ ErrGetInitPoint:
 		Dim sDirName As String
 		' The search starts at position 4 to skip the "C:\" prefix. The trailing "\" added
 		' above makes the last component end with a separator as well.
-		Dim iLevel As Short = CShort(InStr(4, sShortName, "\"))
+		Dim iLevel As Short = InStr(4, sShortName, "\")
 		Do While iLevel
 			sDirName = Dir(Left(sShortName, iLevel - 1), FileAttribute.Directory Or FileAttribute.Hidden Or FileAttribute.System)
 			If sDirName = "" Then
@@ -1110,7 +1106,7 @@ ErrGetInitPoint:
 				Exit Function
 			Else
 				sLongName = sLongName & "\" & sDirName
-				iLevel = CShort(InStr(iLevel + 1, sShortName, "\"))
+				iLevel = InStr(iLevel + 1, sShortName, "\")
 			End If
 		Loop
 		' This keeps the drive letter and colon from the input, then appends the rebuilt

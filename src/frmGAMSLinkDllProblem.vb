@@ -36,8 +36,8 @@ Public Class frmGAMSLinkDllProblem
     End Sub
 
     Private Function OpenLocation(ByRef ThingToOpen As String) As Boolean
-        Dim lRtn, Msg As Integer
-        lRtn = ShellExecute(0&, "open", ThingToOpen, vbNullString, vbNullString, 1&)
+        Dim lRtn As Integer
+        lRtn = ShellExecute(0, "open", ThingToOpen, vbNullString, vbNullString, 1)
         ' ShellExecute returns a value above 32 on success; 32 or less is an error code.
         OpenLocation = (lRtn > 32)
     End Function

@@ -91,11 +91,9 @@ Partial Friend Class frmProgress
     End Sub
 
 	Private Sub frmProgress_Closing(ByVal eventSender As System.Object, ByVal eventArgs As System.ComponentModel.CancelEventArgs) Handles MyBase.Closing
-		Dim cancel_Renamed As Short = eventArgs.Cancel
 		If StopNow = False Then
-			cancel_Renamed = 1
+			eventArgs.Cancel = True
 		End If
-        eventArgs.Cancel = cancel_Renamed
 
     End Sub
 
@@ -141,11 +139,11 @@ Partial Friend Class frmProgress
     End Sub
 
     Public Sub setMax(ByRef max As Integer)
-        ProgressBar.Maximum = CInt(CSng(max))
+        ProgressBar.Maximum = max
     End Sub
 
     Public Sub setMin(ByRef min As Integer)
-        ProgressBar.Minimum = CInt(CSng(min))
+        ProgressBar.Minimum = min
     End Sub
 
     Public Sub setStopEnable()
