@@ -20,7 +20,7 @@ Imports Microsoft.VisualBasic.Compatibility
 	Private ReadGAMSErrorCode As Short
 	Private DontMakeWorkFiles As Boolean
 	Private Const c_Obj As Short = 0
-	Private Const c_Const As Short = 1
+	Private Const c_Con As Short = 1
 	Private Const c_Min As Short = 21
 	Private Const c_Max As Short = 22
 	Private Structure BoundStruct
@@ -561,7 +561,7 @@ errreadgams:
 		frmProgress.DefInstance.setProgress(2)
 		frmProgress.DefInstance.setMessage("Cross-Referencing Variables in Constraints...  (step 3 of 8)")
 		For Count = 0 To mvarStats.n_Con - 1
-			WarnError = GNVars(c_Const, Count, mvarCon(Count).NumVars)
+			WarnError = GNVars(c_Con, Count, mvarCon(Count).NumVars)
 			If WarnError > 0 Then
 				GGetLastError(WarnError, errstring)
 				MsgBox("Problem with GNVars call in GAMSLink.dll.  " & Chr(34) & errstring & Chr(34) & " (" & WarnError & ")." & vbCrLf & "Model reading aborted.", MsgBoxStyle.Exclamation, "GAMSFileReader")
@@ -590,7 +590,7 @@ errreadgams:
 		frmProgress.DefInstance.setMessage("Filling in Constraint Data...  (step 5 of 8)")
 		For Count = 0 To mvarStats.n_Con - 1
 			' get this constraint.
-			WarnError = GRowData(c_Const, Count, mvarCon(Count).Name, mvarCon(Count).BoundType, mvarCon(Count).LwrBound, mvarCon(Count).UprBound, mvarCon(Count).VarNum, mvarCon(Count).AlgShape)
+			WarnError = GRowData(c_Con, Count, mvarCon(Count).Name, mvarCon(Count).BoundType, mvarCon(Count).LwrBound, mvarCon(Count).UprBound, mvarCon(Count).VarNum, mvarCon(Count).AlgShape)
 			If WarnError > 0 Then
 				GGetLastError(WarnError, errstring)
 				MsgBox("Problem with GRowData call in GAMSLink.dll.  " & Chr(34) & errstring & Chr(34) & " (" & WarnError & ")." & vbCrLf & "Model reading aborted.", MsgBoxStyle.Exclamation, "GAMSFileReader")
@@ -924,7 +924,7 @@ MakeWorkFilesErr:
 	''' <summary>
 	''' Returns -1 on success, 0 when the link reports evaluation errors at Point, 1 when
 	''' GGradEval itself fails, and 2 on a raised error. FunctionType uses 0 for objectives and
-	''' 1 for constraints, as c_Obj and c_Const do.
+	''' 1 for constraints, as c_Obj and c_Con do.
 	''' </summary>
 	Public Function GetGradient(ByVal FunctionNum As Integer, ByVal FunctionType As Integer, ByRef Point() As Double, ByRef Gradient() As Double, ByRef FuncVal As Double) As Short
 		Dim ErrString As String
@@ -1030,10 +1030,10 @@ ErrGetInitPoint:
 		End If
 	End Sub
 	Public Sub GetNVars(ByVal FunctionNum As Integer, ByVal FunctionType As Short, ByRef NumVars As Integer)
-		If FunctionType < c_Obj Or FunctionType > c_Const Then
+		If FunctionType < c_Obj Or FunctionType > c_Con Then
 			Err.Raise(-2147220973, , "GAMSFileReader.dll error in GetNVars: " & FunctionType & " is not a valid function type number")
 		End If
-		If FunctionType = c_Const Then
+		If FunctionType = c_Con Then
 			If FunctionNum < 0 Or FunctionNum >= mvarStats.n_Con Then
 				Err.Raise(-2147220973, , "GAMSFileReader.dll error in GetNVars: " & FunctionNum & " is not a valid constraint number")
 			Else
@@ -1074,11 +1074,11 @@ ErrGetInitPoint:
 		If Not OpenLocation(PathToLogFiles) Then Shell("explorer " & Chr(34) & PathToLogFiles & Chr(34))
 	End Sub
 	Private Function OpenLocation(ByRef ThingToOpen As String) As Boolean
-		Dim error1 As Integer
+		Dim lRtn As Integer
 		' ShellExecute reports success with a value above 32. Anything else leaves the result
 		' False.
-		error1 = ShellExecute(0, "open", ThingToOpen, vbNullString, vbNullString, 1)
-		If error1 > 32 Then OpenLocation = True
+		lRtn = ShellExecute(0, "open", ThingToOpen, vbNullString, vbNullString, 1)
+		If lRtn > 32 Then OpenLocation = True
 	End Function
 	''' <summary>
 	''' Each component is passed through Dir, which returns its long form, so "C:\PROGRA~1\App"

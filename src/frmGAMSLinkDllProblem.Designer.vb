@@ -16,7 +16,7 @@ Partial Class frmGAMSLinkDllProblem
     Friend WithEvents lblCompatibility As System.Windows.Forms.Label
     Friend WithEvents cmdUpdateMPECDUMP As System.Windows.Forms.Button
     Friend WithEvents cmdUpdateGAMSLink As System.Windows.Forms.Button
-    Friend WithEvents cmdVewHelpFile As System.Windows.Forms.Button
+    Friend WithEvents cmdViewHelpFile As System.Windows.Forms.Button
     Friend WithEvents Label4 As System.Windows.Forms.Label
 
     'Required by the Windows Form Designer
@@ -33,7 +33,7 @@ Partial Class frmGAMSLinkDllProblem
         Me.lblCompatibility = New System.Windows.Forms.Label
         Me.cmdUpdateMPECDUMP = New System.Windows.Forms.Button
         Me.cmdUpdateGAMSLink = New System.Windows.Forms.Button
-        Me.cmdVewHelpFile = New System.Windows.Forms.Button
+        Me.cmdViewHelpFile = New System.Windows.Forms.Button
         Me.Label4 = New System.Windows.Forms.Label
         Me.SuspendLayout()
         '
@@ -90,13 +90,13 @@ Partial Class frmGAMSLinkDllProblem
         Me.cmdUpdateGAMSLink.TabIndex = 5
         Me.cmdUpdateGAMSLink.Text = "Update GAMSlink.dll"
         '
-        'cmdVewHelpFile
+        'cmdViewHelpFile
         '
-        Me.cmdVewHelpFile.Location = New System.Drawing.Point(216, 192)
-        Me.cmdVewHelpFile.Name = "cmdVewHelpFile"
-        Me.cmdVewHelpFile.Size = New System.Drawing.Size(104, 48)
-        Me.cmdVewHelpFile.TabIndex = 6
-        Me.cmdVewHelpFile.Text = "View Help File"
+        Me.cmdViewHelpFile.Location = New System.Drawing.Point(216, 192)
+        Me.cmdViewHelpFile.Name = "cmdViewHelpFile"
+        Me.cmdViewHelpFile.Size = New System.Drawing.Size(104, 48)
+        Me.cmdViewHelpFile.TabIndex = 6
+        Me.cmdViewHelpFile.Text = "View Help File"
         '
         'Label4
         '
@@ -112,7 +112,7 @@ Partial Class frmGAMSLinkDllProblem
         Me.AutoScaleBaseSize = New System.Drawing.Size(5, 13)
         Me.ClientSize = New System.Drawing.Size(328, 263)
         Me.Controls.Add(Me.Label4)
-        Me.Controls.Add(Me.cmdVewHelpFile)
+        Me.Controls.Add(Me.cmdViewHelpFile)
         Me.Controls.Add(Me.cmdUpdateGAMSLink)
         Me.Controls.Add(Me.cmdUpdateMPECDUMP)
         Me.Controls.Add(Me.lblCompatibility)

@@ -29,7 +29,7 @@ Public Class frmGAMSLinkDllProblem
         Me.Close()
     End Sub
 
-    Private Sub cmdVewHelpFile_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdVewHelpFile.Click
+    Private Sub cmdViewHelpFile_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdViewHelpFile.Click
         ChDrive(MYPATH)
         ChDir(MYPATH)
         OpenLocation(MYPATH + "\GAMSReaderNETHelp.chm")
